@@ -62,10 +62,17 @@ Public Class PadFlowTests
 
     Private Shared ReadOnly [Continue] As New Point(32, 47), ExitBack As New Point(205, 47), Clear As New Point(36, 12), Ok As New Point(206, 12)
 
-    Private Function Signing() As String()
+    ' Start Demo, then Continue on the terms; returns the terms screen.
+    Private Function BindingText() As String()
         form.cmdStart.PerformClick()
+        BindingText = Lcd(form.SigPlusNET1)
         Pen([Continue])
         Assert.True(Pump(Function() Shows(200, 45, "Back")))
+    End Function
+
+    ' On to the signing strip; returns its screen before any ink.
+    Private Function Signing() As String()
+        BindingText()
         Pen([Continue])
         Assert.True(Pump(Function() Lcd(form.SigPlusNET1).All(Function(row) Not row.Contains("#"))))
         Return Lcd(form.SigPlusNET1)
@@ -97,10 +104,7 @@ Public Class PadFlowTests
 
     <Fact>
     Public Sub ContinueOnTheTermsShowsTheBindingTextWithContinueAndBack()
-        form.cmdStart.PerformClick()
-        Dim terms = Lcd(form.SigPlusNET1)
-        Pen([Continue])
-        Assert.True(Pump(Function() Shows(200, 45, "Back")))
+        Dim terms = BindingText()
         Assert.False(Shows(200, 45, "Exit"))
         Assert.True(Shows(15, 45, "Continue"))
         Assert.NotEqual(terms.Take(40), Lcd(form.SigPlusNET1).Take(40))
@@ -116,10 +120,7 @@ Public Class PadFlowTests
 
     <Fact>
     Public Sub BackOnTheBindingTextShowsTheTermsAgain()
-        form.cmdStart.PerformClick()
-        Dim terms = Lcd(form.SigPlusNET1)
-        Pen([Continue])
-        Assert.True(Pump(Function() Shows(200, 45, "Back")))
+        Dim terms = BindingText()
         Pen(ExitBack)
         Assert.True(Pump(Function() Lcd(form.SigPlusNET1).SequenceEqual(terms)))
         Pen([Continue])
