@@ -23,11 +23,12 @@ Namespace Topaz
             Draw(1, Sub(g) g.Clear(Color.White))
         End Sub
 
-        ' Draws on a buffer, then repaints at once, as the pad's LCD changes at once.
+        ' Draws on a buffer, then repaints at once when it is the shown one, as the pad's LCD changes at once.
         Private Sub Draw(dest As Integer, paint As Action(Of Graphics))
             Using g = Buffer(dest)
                 paint(g)
             End Using
+            If dest = 1 Then Return
             Refresh()
             If IsHandleCreated Then             ' shows the change now, while Form1 sleeps on the UI thread too
                 Using g = CreateGraphics()
