@@ -42,10 +42,10 @@ Public Class Form1
 
         ' The downloads run before the tablet is started, so a failed request throws here and
         ' leaves the pad untouched.
-        sign = New Bitmap(wc.OpenRead(bitmapUrl))
-        ok = New Bitmap(wc.OpenRead(bitmapUrl2))
-        clear = New Bitmap(wc.OpenRead(bitmapUrl3))
-        please = New Bitmap(wc.OpenRead(bitmapUrl4))
+        sign = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl)))
+        ok = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl2)))
+        clear = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl3)))
+        please = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl4)))
 
         wc = Nothing
 
@@ -278,6 +278,7 @@ Public Class Form1
                 ' The tablet is stopped before exit, and FormClosing repeats the reset.
                 SigPlusNET1.SetTabletState(0)       'stop the Tablet too!
                 Application.Exit()                  ' Close the App if the exit button is hit
+                Exit Sub                            ' FormClosing has reset the pad; restart nothing
 
             ElseIf screen = 2 Then              'Go back to screen #1
 

@@ -14,8 +14,6 @@ Public Class PadFlowTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Close()
-        ' The four Bitmaps of a run keep their downloads open; a new run of the program would have four more.
-        ServicePointManager.FindServicePoint(New Uri("http://www.signaturepad.example/"), WebRequest.DefaultWebProxy).ConnectionLimit += 4
     End Sub
 
     ' The pad's painted image, one string a LCD row, "#" where it is dark.
@@ -93,6 +91,7 @@ Public Class PadFlowTests
     <Fact>
     Public Sub StartDemoShowsTheTermsWrappedWithContinueAndExit()
         form.cmdStart.PerformClick()
+        form.cmdStart.PerformClick()        ' pressed again, it fetches the graphics again and starts over
         Dim screen = Lcd(form.SigPlusNET1)
         Dim lines = Enumerable.Range(1, 39).Count(Function(y) screen(y).Contains("#") AndAlso Not screen(y - 1).Contains("#"))
         Assert.True(lines > 1, String.Join(vbLf, screen))
