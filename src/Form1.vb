@@ -35,17 +35,17 @@ Public Class Form1
     Private Sub cmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStart.Click
         Dim wc As New WebClient
 
-        Dim bitmapUrl As String = "http://www.signaturepad.example/images/Sign.bmp"
-        Dim bitmapUrl2 As String = "http://www.signaturepad.example/images/OK.bmp"
-        Dim bitmapUrl3 As String = "http://www.signaturepad.example/images/CLEAR.bmp"
-        Dim bitmapUrl4 As String = "http://www.signaturepad.example/images/please.bmp"
+        Dim signUrl As String = "http://www.signaturepad.example/images/Sign.bmp"
+        Dim okUrl As String = "http://www.signaturepad.example/images/OK.bmp"
+        Dim clearUrl As String = "http://www.signaturepad.example/images/CLEAR.bmp"
+        Dim pleaseUrl As String = "http://www.signaturepad.example/images/please.bmp"
 
         ' The downloads run before the tablet is started, so a failed request throws here and
         ' leaves the pad untouched.
-        sign = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl)))
-        ok = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl2)))
-        clear = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl3)))
-        please = New Bitmap(New IO.MemoryStream(wc.DownloadData(bitmapUrl4)))
+        sign = New Bitmap(New IO.MemoryStream(wc.DownloadData(signUrl)))
+        ok = New Bitmap(New IO.MemoryStream(wc.DownloadData(okUrl)))
+        clear = New Bitmap(New IO.MemoryStream(wc.DownloadData(clearUrl)))
+        please = New Bitmap(New IO.MemoryStream(wc.DownloadData(pleaseUrl)))
 
         wc = Nothing
 
