@@ -29,8 +29,8 @@ Public Class Form1
     ''' Both strings go to AutoKey when Okay is pressed, so they must hold exactly the text the
     ''' signer was shown.
     ''' </summary>
-    Dim data As String          ' Autokey data member variables
-    Dim data2 As String         'Autokey data member variables
+    Dim termsText As String     ' Autokey data member variables
+    Dim bindingText As String   'Autokey data member variables
 
     Private Sub cmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStart.Click
         Dim wc As New WebClient
@@ -75,10 +75,10 @@ Public Class Form1
         Dim myFont As New Font("Arial", 9, FontStyle.Regular)          ' font to dispaly in
         ' Changing this text changes what the signature is bound to. Keep it identical to the copy
         ' set in the Back branch of Timer1_Tick.
-        data = "These are sample terms and conditions. Please press Continue."
+        termsText = "These are sample terms and conditions. Please press Continue."
 
         ' split the string into an array of words
-        arrWords = data.Split(CChar(" "))
+        arrWords = termsText.Split(CChar(" "))
         StrOut = ""             ' line to display
         StrLine = ""            ' current line being measured
 
@@ -178,10 +178,10 @@ Public Class Form1
 
                 ' sample string data
                 Dim myFont As New Font("Arial", 9, FontStyle.Regular)          ' font to dispaly in
-                data2 = "We'll bind the signature to all the displayed text. Please press Continue."
+                bindingText = "We'll bind the signature to all the displayed text. Please press Continue."
 
                 ' split the string into an array of words
-                arrWords = data2.Split(CChar(" "))
+                arrWords = bindingText.Split(CChar(" "))
                 StrOut = ""             ' line to display
                 StrLine = ""            ' current line being measured
 
@@ -295,9 +295,9 @@ Public Class Form1
                 Dim myFont As New Font("Arial", 9, FontStyle.Regular)          ' font to dispaly in
                 ' Must match the string set in cmdStart_Click so that AutoKey binds to the text
                 ' shown.
-                data = "These are sample terms and conditions. Please press Continue."
+                termsText = "These are sample terms and conditions. Please press Continue."
                 ' split the string into an array of words
-                arrWords = data.Split(CChar(" "))
+                arrWords = termsText.Split(CChar(" "))
                 StrOut = ""             ' line to display
                 StrLine = ""            ' current line being measured
                 Dim TextY As Integer        ' Y location on screen
@@ -374,16 +374,16 @@ Public Class Form1
         If SigPlusNET1.KeyPadQueryHotSpot(3) > 0 Then
             ' Okay button was pushed.
             SigPlusNET1.ClearSigWindow(1)       'No signature while in window
-            ' Reachable only after screen 2 has set data2 and added hot spot 3, so both AutoKey
-            ' strings hold the displayed text here.
+            ' Reachable only after screen 2 has set bindingText and added hot spot 3, so both
+            ' AutoKey strings hold the displayed text here.
             Timer1.Enabled = False
             SigPlusNET1.SetSigCompressionMode(1)       'Set the compression mode to 1.
 
             ' Begin sending data to tablet package
             SigPlusNET1.AutoKeyStart()
             ' Fed in display order, with the terms first.
-            SigPlusNET1.SetAutoKeyData(data) ' tell the tablet package what the signature is bound to on the screen.
-            SigPlusNET1.SetAutoKeyData(data2) ' tell the tablet package what the signature is bound to on the screen.
+            SigPlusNET1.SetAutoKeyData(termsText) ' tell the tablet package what the signature is bound to on the screen.
+            SigPlusNET1.SetAutoKeyData(bindingText) ' tell the tablet package what the signature is bound to on the screen.
             ' End sending data to tablet package
             SigPlusNET1.AutoKeyFinish()
 
