@@ -78,7 +78,7 @@ Public Class Form1
         termsText = "These are sample terms and conditions. Please press Continue."
 
         ' split the string into an array of words
-        arrWords = termsText.Split(CChar(" "))
+        arrWords = termsText.Split(" "c)
         StrOut = ""             ' line to display
         StrLine = ""            ' current line being measured
 
@@ -181,7 +181,7 @@ Public Class Form1
                 bindingText = "We'll bind the signature to all the displayed text. Please press Continue."
 
                 ' split the string into an array of words
-                arrWords = bindingText.Split(CChar(" "))
+                arrWords = bindingText.Split(" "c)
                 StrOut = ""             ' line to display
                 StrLine = ""            ' current line being measured
 
@@ -297,7 +297,7 @@ Public Class Form1
                 ' shown.
                 termsText = "These are sample terms and conditions. Please press Continue."
                 ' split the string into an array of words
-                arrWords = termsText.Split(CChar(" "))
+                arrWords = termsText.Split(" "c)
                 StrOut = ""             ' line to display
                 StrLine = ""            ' current line being measured
                 Dim TextY As Integer        ' Y location on screen
